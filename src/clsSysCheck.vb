@@ -338,7 +338,7 @@ Public Class clsSysCheck
             aTextbox.AppendText("      [3] CheckInstallPath: [ok] Directory exists: " + strInstallPath + vbNewLine)
             bTestOK = True
         Else
-            aTextbox.AppendText("      [3] CheckInstallPath: [fail] Install path not present: " + strInstallPath)
+            aTextbox.AppendText("      [3] CheckInstallPath: [fail] Install path not present: " + strInstallPath + vbNewLine)
         End If
         TestInstallation_CheckInstallPath = bTestOK
 
