@@ -428,6 +428,7 @@ Public Class clsSysCheck
                             If IO.Directory.GetFiles(strInstallPath + "\tools").GetLength(0) = iTool Then
                                 If IO.Directory.GetFiles(strInstallPath + "\twain").GetLength(0) = iTwain Then
                                     aTextbox.AppendText("      [5] CheckFileCount: [ok] file count in all folders are ok")
+                                    bTestOK = True
                                 Else
                                     aTextbox.AppendText("      [5] CheckFileCount: [fail] wrong file number in twain folder")
                                 End If
@@ -451,8 +452,6 @@ Public Class clsSysCheck
         End If
 
         aTextbox.AppendText(vbNewLine)
-
-        bTestOK = True
 
         TestInstallation_CheckFileCount = bTestOK
     End Function
@@ -1004,7 +1003,7 @@ Public Class clsSysCheck
     End Function
 
     ''' <summary>
-    ''' returns String.Empty if value not found
+    ''' returns strDefaultValue if value not found
     ''' </summary>
     ''' <param name="strPath"></param>
     ''' <param name="strKey"></param>
@@ -1013,11 +1012,11 @@ Public Class clsSysCheck
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Shared Function GetRegValue_HKLM(ByVal strPath As String, ByVal strKey As String, ByVal strDefaultValue As String, ByRef strMessage As String) As String
-        ' The key is opened read-only. A missing key or value yields an empty string plus a
+        ' The key is opened read-only. A missing key or value yields strDefaultValue plus a
         ' message naming what was absent. strMessage is cleared first, so it only ever describes
         ' this call. An empty strKey reads the key's unnamed default value, which the TypeLib and
         ' CLSID lookups rely on.
-        Dim strValue As String = ""
+        Dim strValue As String = strDefaultValue
         strMessage = ""
         Dim rkey As Microsoft.Win32.RegistryKey
         rkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strPath, False)
@@ -1032,6 +1031,7 @@ Public Class clsSysCheck
             Else
                 strMessage = "[FAIL] Registry key not present: " + strKey
             End If
+            rkey.Close()
         Else
             strMessage = "[FAIL] Registry path not present: [HKLM]\" + strPath
         End If
@@ -1040,7 +1040,7 @@ Public Class clsSysCheck
 
 
     ''' <summary>
-    ''' returns String.Empty if value not found
+    ''' returns strDefaultValue if value not found
     ''' </summary>
     ''' <param name="strPath"></param>
     ''' <param name="strKey"></param>
@@ -1049,7 +1049,7 @@ Public Class clsSysCheck
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Shared Function GetRegValue_HKCR(ByVal strPath As String, ByVal strKey As String, ByVal strDefaultValue As String, ByRef strMessage As String) As String
-        Dim strValue As String = ""
+        Dim strValue As String = strDefaultValue
         strMessage = ""
         Dim rkey As Microsoft.Win32.RegistryKey
         ' Reads through HKEY_CLASSES_ROOT, the merged view of per-machine and per-user class
@@ -1062,6 +1062,7 @@ Public Class clsSysCheck
             Else
                 strMessage = "[FAIL] Registry key not present: " + strKey
             End If
+            rkey.Close()
         Else
             strMessage = "[FAIL] Registry path not present: [HKCR]\" + strPath
         End If
