@@ -769,40 +769,40 @@ Public Class clsSysCheck
     End Function
 
     Private Shared Function TestSceyeService_Registry(ByRef aTextbox As System.Windows.Forms.RichTextBox) As String
-        Dim strErrorMsg As String = ""
-        Dim strErrorMsg2 As String = ""
-        Dim strErrorMsg3 As String = ""
+        Dim strErr_TypeLib_path As String = ""
+        Dim strErr_Clsid_path As String = ""
+        Dim strErr_AppId_path As String = ""
 
         'try 32/64bit locations
-        Dim strClsid As String = GetRegValue_HKLM("Software\Classes\TypeLib\{AC0CD506-27BE-4635-9640-A83F6A4074DF}\1.0\0\win32", "", "", strErrorMsg)
+        Dim strTypelib As String = GetRegValue_HKLM("Software\Classes\TypeLib\{AC0CD506-27BE-4635-9640-A83F6A4074DF}\1.0\0\win32", "", "", strErr_TypeLib_path)
         ' Wow6432Node path first, then the plain Classes path. The TypeLib lookup above has no
         ' such fallback.
-        Dim strClsidPath As String = GetRegValue_HKLM("Software\Classes\Wow6432Node\CLSID\{0E58AE98-3CD0-4BFC-9A72-2AA5562FFE49}\LocalServer32", "", "", strErrorMsg2)
+        Dim strClsid As String = GetRegValue_HKLM("Software\Classes\Wow6432Node\CLSID\{0E58AE98-3CD0-4BFC-9A72-2AA5562FFE49}\LocalServer32", "", "", strErr_Clsid_path)
         ' When both lookups fail, only the second lookup's error reaches the report.
-        If strClsidPath.Length = 0 Then
-            strErrorMsg2 = ""
-            strClsidPath = GetRegValue_HKLM("Software\Classes\CLSID\{0E58AE98-3CD0-4BFC-9A72-2AA5562FFE49}\LocalServer32", "", "", strErrorMsg2)
+        If strClsid.Length = 0 Then
+            strErr_Clsid_path = ""
+            strClsid = GetRegValue_HKLM("Software\Classes\CLSID\{0E58AE98-3CD0-4BFC-9A72-2AA5562FFE49}\LocalServer32", "", "", strErr_Clsid_path)
         End If
-        Dim strAppId As String = GetRegValue_HKLM("SOFTWARE\Wow6432Node\Classes\AppID\SC_sceye_service.EXE", "AppID", "", strErrorMsg3)
+        Dim strAppId As String = GetRegValue_HKLM("SOFTWARE\Wow6432Node\Classes\AppID\SC_sceye_service.EXE", "AppID", "", strErr_AppId_path)
         If strAppId.Length = 0 Then
-            strErrorMsg3 = ""
-            strAppId = GetRegValue_HKLM("SOFTWARE\Classes\AppID\SC_sceye_service.EXE", "AppID", "", strErrorMsg3)
+            strErr_AppId_path = ""
+            strAppId = GetRegValue_HKLM("SOFTWARE\Classes\AppID\SC_sceye_service.EXE", "AppID", "", strErr_AppId_path)
         End If
 
-        If strClsid.Length = 0 Then
-            aTextbox.AppendText("      [1] Typelib entry [fail] entry not found: " + strErrorMsg)
+        If strTypelib.Length = 0 Then
+            aTextbox.AppendText("      [1] Typelib entry [fail] entry not found: " + strErr_TypeLib_path)
         Else
-            aTextbox.AppendText("      [1] Typelib entry [ok] entry found: " + strClsid)
+            aTextbox.AppendText("      [1] Typelib entry [ok] entry found: " + strTypelib)
         End If
         aTextbox.AppendText(vbNewLine)
-        If strClsidPath.Length = 0 Then
-            aTextbox.AppendText("      [2] ClassID entry [fail] entry not found: " + strErrorMsg2)
+        If strClsid.Length = 0 Then
+            aTextbox.AppendText("      [2] ClassID entry [fail] entry not found: " + strErr_Clsid_path)
         Else
-            aTextbox.AppendText("      [2] ClassID entry [ok] entry found: " + strClsidPath)
+            aTextbox.AppendText("      [2] ClassID entry [ok] entry found: " + strClsid)
         End If
         aTextbox.AppendText(vbNewLine)
         If strAppId.Length = 0 Then
-            aTextbox.AppendText("      [3] AppID entry [fail] entry not found: " + strErrorMsg3)
+            aTextbox.AppendText("      [3] AppID entry [fail] entry not found: " + strErr_AppId_path)
         Else
             aTextbox.AppendText("      [3] AppID entry [ok] entry found: " + strAppId)
         End If
@@ -811,12 +811,11 @@ Public Class clsSysCheck
         ' The TypeLib win32 default value is the path of the file holding the type library. It is
         ' returned as the service path for the file and dependency checks, while the CLSID and
         ' AppID values are only reported.
-        Return strClsid
+        Return strTypelib
     End Function
 
 
     Private Shared Function TestSceyeMainOCX_Registry(ByRef aTextbox As System.Windows.Forms.RichTextBox) As String
-        Dim strErrorMsg As String = ""
         Dim strErr_TypeLib_path As String = ""
         Dim strErr_Clsid_path As String = ""
         Dim strErr_Proppage_path As String = ""
